@@ -4,6 +4,7 @@ Imports Autodesk.AutoCAD.DatabaseServices
 ''' Layer name, description and color, plus helpers that act on a given drawing database.
 ''' </summary>
 Public Class ZALVITRO_Layers
+    Implements IComparable(Of ZALVITRO_Layers)
     Private _Name As String = ""
     Private _Description As String = ""
     Private _Color As Autodesk.AutoCAD.Colors.Color
@@ -34,6 +35,13 @@ Public Class ZALVITRO_Layers
             _Color = Value
         End Set
     End Property
+
+    ''' <summary>
+    ''' Orders layers by name, so a list of them can be sorted.
+    ''' </summary>
+    Public Function CompareTo(other As ZALVITRO_Layers) As Integer Implements IComparable(Of ZALVITRO_Layers).CompareTo
+        Return String.Compare(_Name, other.Name)
+    End Function
 
     ''' <summary>
     ''' Runs in its own transaction. Returns True when the layer exists afterwards, including when
