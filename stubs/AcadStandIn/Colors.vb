@@ -7,7 +7,7 @@ Namespace Global.Autodesk.AutoCAD.Colors
     End Enum
 
     Public Class Color
-        Public ReadOnly Property ColorIndex As Short
+        Friend ReadOnly Property ColorIndex As Short
 
         Private Sub New(index As Short)
             ColorIndex = index
@@ -17,10 +17,6 @@ Namespace Global.Autodesk.AutoCAD.Colors
         Public Shared Function FromColorIndex(method As ColorMethod, index As Short) As Color
             If index < 0 OrElse index > 256 Then Throw New Runtime.Exception(Runtime.ErrorStatus.InvalidInput)
             Return New Color(index)
-        End Function
-
-        Public Overrides Function ToString() As String
-            Return ColorIndex.ToString()
         End Function
     End Class
 

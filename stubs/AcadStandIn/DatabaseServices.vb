@@ -427,9 +427,9 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
         Public ReadOnly Property TextStyleTableId As ObjectId
         Public ReadOnly Property BlockTableId As ObjectId
         Public ReadOnly Property RegAppTableId As ObjectId
-        Public Property Clayer As ObjectId
+        Private _clayer As ObjectId
+        Private _insbase As Point3d
         Public Property Textstyle As ObjectId
-        Public Property Insbase As Point3d
         ''' <summary>The file the drawing was read from or saved to; Nothing while untitled.</summary>
         Friend FileName As String
         Friend Modified As Boolean
@@ -444,6 +444,18 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
             If buildDefaultDrawing Then BuildDefaults()
         End Sub
 
+        Public ReadOnly Property Clayer As ObjectId
+            Get
+                Return _clayer
+            End Get
+        End Property
+
+        Public ReadOnly Property Insbase As Point3d
+            Get
+                Return _insbase
+            End Get
+        End Property
+
         Private Function AddTable(table As SymbolTable) As ObjectId
             table.Db = Me
             table.Handle = NextHandle()
@@ -455,7 +467,7 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
             For Each name In {"ByBlock", "ByLayer", "Continuous"}
                 lt.Add(New LinetypeTableRecord With {.Name = name, .Comments = If(name = "Continuous", "Solid line", "")})
             Next
-            Clayer = Table(LayerTableId).Add(New LayerTableRecord With {.Name = "0", .LinetypeObjectId = lt("Continuous")})
+            _clayer = Table(LayerTableId).Add(New LayerTableRecord With {.Name = "0", .LinetypeObjectId = lt("Continuous")})
             Textstyle = Table(TextStyleTableId).Add(New TextStyleTableRecord With {.Name = "Standard", .FileName = "txt"})
             Table(BlockTableId).Add(New BlockTableRecord With {.Name = BlockTableRecord.ModelSpace})
             Table(BlockTableId).Add(New BlockTableRecord With {.Name = BlockTableRecord.PaperSpace})
@@ -512,7 +524,7 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
             If Table(LayerTableId).Records.Count = 0 Then BuildDefaults()
             For Each line In File.ReadAllLines(fileName)
                 If line.StartsWith("Insbase ") Then
-                    Insbase = New Point3d(line.Substring(8).Split(","c).Select(Function(s) Double.Parse(s, Globalization.CultureInfo.InvariantCulture)).ToArray())
+                    _insbase = New Point3d(line.Substring(8).Split(","c).Select(Function(s) Double.Parse(s, Globalization.CultureInfo.InvariantCulture)).ToArray())
                 End If
             Next
             Me.FileName = Path.GetFullPath(fileName)

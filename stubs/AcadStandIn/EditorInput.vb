@@ -13,7 +13,7 @@ Namespace Global.Autodesk.AutoCAD.EditorInput
     End Enum
 
     Public Class PromptPointOptions
-        Public ReadOnly Property Message As String
+        Friend ReadOnly Message As String
         Public Property AllowNone As Boolean
 
         Public Sub New(message As String)
@@ -24,7 +24,7 @@ Namespace Global.Autodesk.AutoCAD.EditorInput
     Public Class PromptCornerOptions
         Inherits PromptPointOptions
         Public Property UseDashedLine As Boolean
-        Public ReadOnly Property BasePoint As Point3d
+        Friend ReadOnly BasePoint As Point3d
 
         Public Sub New(message As String, basePoint As Point3d)
             MyBase.New(message)
@@ -33,7 +33,7 @@ Namespace Global.Autodesk.AutoCAD.EditorInput
     End Class
 
     Public Class PromptEntityOptions
-        Public ReadOnly Property Message As String
+        Friend ReadOnly Message As String
         Friend RejectMessage As String
         Friend ReadOnly Allowed As New List(Of KeyValuePair(Of Type, Boolean))
 

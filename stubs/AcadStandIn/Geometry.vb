@@ -22,8 +22,8 @@ Namespace Global.Autodesk.AutoCAD.Geometry
     End Structure
 
     Public Structure Vector2d
-        Public ReadOnly Property X As Double
-        Public ReadOnly Property Y As Double
+        Friend ReadOnly Property X As Double
+        Friend ReadOnly Property Y As Double
 
         Public Sub New(x As Double, y As Double)
             Me.X = x
@@ -40,9 +40,9 @@ Namespace Global.Autodesk.AutoCAD.Geometry
     End Structure
 
     Public Structure Vector3d
-        Public ReadOnly Property X As Double
-        Public ReadOnly Property Y As Double
-        Public ReadOnly Property Z As Double
+        Friend ReadOnly Property X As Double
+        Friend ReadOnly Property Y As Double
+        Friend ReadOnly Property Z As Double
 
         Public Sub New(x As Double, y As Double, z As Double)
             Me.X = x

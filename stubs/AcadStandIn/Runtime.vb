@@ -4,7 +4,6 @@ Imports System.Globalization
 Namespace Global.Autodesk.AutoCAD.Runtime
 
     Public Enum ErrorStatus
-        OK = 0
         KeyNotFound = 1
         InvalidInput = 2
         WasErased = 3
