@@ -112,7 +112,7 @@ Namespace Global.Autodesk.AutoCAD.EditorInput
         End Sub
 
         Public Sub WriteMessage(message As String, ParamArray parameter As Object())
-            Console.Write(If(parameter.Length = 0, message, String.Format(message, parameter)))
+            Console.Write(String.Format(message, parameter))
         End Sub
 
         ''' <summary>Writes the prompt and reads a line: end of input or *Cancel* cancels, an empty line is None where allowed.</summary>
