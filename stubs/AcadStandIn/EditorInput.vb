@@ -24,11 +24,10 @@ Namespace Global.Autodesk.AutoCAD.EditorInput
     Public Class PromptCornerOptions
         Inherits PromptPointOptions
         Public Property UseDashedLine As Boolean
-        Friend ReadOnly BasePoint As Point3d
 
+        ''' <summary>Nothing is drawn, so the rubber band from basePoint is not kept.</summary>
         Public Sub New(message As String, basePoint As Point3d)
             MyBase.New(message)
-            Me.BasePoint = basePoint
         End Sub
     End Class
 

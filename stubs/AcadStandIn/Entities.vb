@@ -36,7 +36,8 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
                 Return _layer
             End Get
             Set(value As String)
-                Dim rec = If(Db, Database.Working).Table(If(Db, Database.Working).LayerTableId).Find(value)
+                Dim owner = If(Db, Database.Working)
+                Dim rec = owner.Table(owner.LayerTableId).Find(value)
                 If rec Is Nothing Then Throw New AcException(ErrorStatus.BadLayerName)
                 _layer = rec.Name
             End Set
