@@ -23,6 +23,11 @@ Friend Module Host
         Return ActiveDb().LiveEntities().ToList()
     End Function
 
+    ''' <summary>The document locks the active drawing still holds.</summary>
+    Function Locks() As Integer
+        Return Core.Application.DocumentManager.MdiActiveDocument.Locks
+    End Function
+
     Function Ctl(Of T As Control)(f As Form, name As String) As T
         Return DirectCast(f.Controls.Find(name, True)(0), T)
     End Function
@@ -30,7 +35,8 @@ Friend Module Host
     ''' <summary>
     ''' Runs action with input as the typed lines and returns what was written to the command line.
     ''' A timer closes each message box (adding its text to messages) and hands every other form
-    ''' that shows to onForm once.
+    ''' that shows to onForm once. An exception that onForm lets out, which a posted call would
+    ''' lose, closes the forms and is thrown here.
     ''' </summary>
     Function Run(input As String, action As Action, Optional messages As List(Of String) = Nothing, Optional onForm As Action(Of Form) = Nothing) As String
         Dim oldIn = Console.In, oldOut = Console.Out
@@ -38,6 +44,18 @@ Friend Module Host
         Console.SetIn(New StringReader(input))
         Console.SetOut(written)
         Dim seen As New HashSet(Of Form)
+        Dim failure As Exception = Nothing
+        Dim handOn As Action(Of Form) =
+            Sub(f)
+                Try
+                    onForm(f)
+                Catch ex As Exception
+                    failure = ex
+                    For Each open In System.Windows.Forms.Application.OpenForms.Cast(Of Form)().ToList()
+                        open.Close()
+                    Next
+                End Try
+            End Sub
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick,
             Sub()
@@ -47,7 +65,7 @@ Friend Module Host
                         f.Close()
                     ElseIf onForm IsNot Nothing AndAlso f.Visible AndAlso seen.Add(f) Then
                         ' Posted, so that this tick ends and the timer can close the message boxes it brings.
-                        f.BeginInvoke(onForm, f)
+                        f.BeginInvoke(handOn, f)
                     End If
                 Next
             End Sub
@@ -59,6 +77,7 @@ Friend Module Host
             Console.SetIn(oldIn)
             Console.SetOut(oldOut)
         End Try
+        If failure IsNot Nothing Then Throw New InvalidOperationException("A form's handler threw.", failure)
         Return written.ToString()
     End Function
 
