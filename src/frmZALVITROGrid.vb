@@ -89,8 +89,10 @@ Public Class frmZALVITROGrid
             My.Settings.UsePrefixEast = tbEast.Text
             My.Settings.UsePrefixNorth = tbNorth.Text
             My.Settings.Save()
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+        Catch ex As System.Exception
+            ' A field that is no number is reported, and the dialog stays open to put it right.
             MsgBox(ex.Message)
+            Exit Sub
         End Try
 
         ' The form is hidden before the point prompts so the user can pick in the drawing.
@@ -111,6 +113,8 @@ Public Class frmZALVITROGrid
         Dim acPntVar2 As ZALVITRO_Point = Nothing
         Try
             acPntVar = ZALVITRO_Acad_Utilities.GetPointFromUser("Select Lower Left of Grid")
+            ' Exit sub if no point was picked
+            If acPntVar Is Nothing Then Exit Sub
             acPntVar2 = ZALVITRO_Acad_Utilities.GetCornerFromUser("Select Upper Right of Grid", acPntVar)
             Dim acHori1 As Point3d = Nothing
             Dim acHori2 As Point3d = Nothing
@@ -124,14 +128,12 @@ Public Class frmZALVITROGrid
                 acRBGrid.Add(New TypedValue(DxfCode.ExtendedDataAsciiString, "GRID"))
                 acRBGrid.Add(New TypedValue(DxfCode.ExtendedDataAsciiString, "GRID"))
                 ' 1 = Grid              2 = Paving      
-                acRBGrid.Add(New TypedValue(DxfCode.ExtendedDataAsciiString, 1))
+                acRBGrid.Add(New TypedValue(DxfCode.ExtendedDataAsciiString, "1"))
                 ' AutoCAD rejects xdata whose app name is not in the RegApp table, so the name is
                 ' registered before any grid entity is drawn.
                 ZALVITRO_Acad_Utilities.AddRegAppTableRec("ZALVITRO_APP010124GRID")
             End Using
-            ' Exit sub if no point was picked
-            If acPntVar.x = 0.0 Then Exit Sub
-            If acPntVar2.x = 0.0 Then Exit Sub
+            If acPntVar2 Is Nothing Then Exit Sub
             Dim xSP As Double = CDbl(tbXSpacing.Text.ToString)
             Dim ySP As Double = CDbl(tbYSpacing.Text.ToString)
             Dim ht2 As Double = CDbl(tbHeight.Text.ToString)
@@ -144,9 +146,9 @@ Public Class frmZALVITROGrid
                 ZALVITRO_Acad_Utilities.CreateLayer(strLayer, 0, "Continuous")
             End If
 
-            ' Zero spacing would never shrink the remaining span, so the drawing loops below would
-            ' not end.
-            If xSP = 0.0 Or ySP = 0.0 Then
+            ' Zero or negative spacing would never shrink the remaining span, so the drawing loops
+            ' below would not end.
+            If xSP <= 0.0 Or ySP <= 0.0 Then
                 MsgBox("Error: Spacing cannot be zero!", MsgBoxStyle.Critical)
                 Exit Sub
             End If
@@ -174,18 +176,11 @@ Public Class frmZALVITROGrid
             Dim acVertBase2 As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(New Point3d(upperLeftx, upperLefty, 0.0), Math.PI / 2, yPos)
 
             ' Find first horizontal offset
-            If ySP >= 1000.0 Then
-                ' The first line snaps up to a multiple of 1000, 100 or 1 chosen by spacing size,
-                ' not to a multiple of the spacing. For example, start y 1234.5 with spacing 250
-                ' gives Ceiling(12.345) = 13, so the offset is 1300 - 1234.5 = 65.5 and lines fall
-                ' at 1300, 1550 and so on. A start already on a multiple gives offset 0, and the
-                ' first line lies on the edge.
-                yOffset = (Math.Ceiling(upperLefty * 0.001)) * 1000.0 - upperLefty
-            ElseIf ySP < 1000.0 And ySP >= 100.0 Then
-                yOffset = (Math.Ceiling(upperLefty * 0.01) * 100.0) - upperLefty
-            ElseIf ySP < 100 Then
-                yOffset = (Math.Ceiling(upperLefty)) - upperLefty
-            End If
+            ' The first line snaps up to a multiple of the spacing. For example, start y 1234.5
+            ' with spacing 250 gives Ceiling(4.938) = 5, so the offset is 1250 - 1234.5 = 15.5 and
+            ' lines fall at 1250, 1500 and so on. A start already on a multiple gives offset 0, and
+            ' the first line lies on the edge.
+            yOffset = Math.Ceiling(upperLefty / ySP) * ySP - upperLefty
 
             ' Track created entities for rollback
             Dim createdEntityIds As New List(Of ObjectId)
@@ -283,15 +278,9 @@ Public Class frmZALVITROGrid
             ' VERTICAL LINES SECTION
             If Not cancelledByUser Then
                 ' Find first vertical offset
-                If xSP >= 1000.0 Then
-                    ' yOffset is reused here for the x direction, with the same 1000/100/1
-                    ' rounding as the northings.
-                    yOffset = (Math.Ceiling(upperLeftx * 0.001)) * 1000.0 - upperLeftx
-                ElseIf xSP < 1000.0 And xSP >= 100.0 Then
-                    yOffset = (Math.Ceiling(upperLeftx * 0.01) * 100.0) - upperLeftx
-                ElseIf xSP < 100 Then
-                    yOffset = (Math.Ceiling(upperLeftx)) - upperLeftx
-                End If
+                ' yOffset is reused here for the x direction, snapping up to a multiple of the x
+                ' spacing as the northings do.
+                yOffset = Math.Ceiling(upperLeftx / xSP) * xSP - upperLeftx
 
                 ' Draw first vertical line
                 acVert1 = ZALVITRO_Acad_Utilities.PolarPoint(acVertBase1, 0, yOffset)
@@ -368,9 +357,10 @@ Public Class frmZALVITROGrid
 
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
+        Finally
+            ' Every way out of the drawing, an early Exit Sub included, closes the hidden form.
+            Close()
         End Try
-
-        Close()
     End Sub
 
     Private Sub frmZALVITROGrid_FormClosing(sender As Object, e As FormClosingEventArgs) Handles MyBase.FormClosing

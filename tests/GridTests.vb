@@ -52,7 +52,7 @@ Public Class GridTests
                                    Assert.Equal(1300.0, l.EndPoint.X)
                                End Sub)
         Dim vertical = lines.Except(horizontal).ToList()
-        Assert.Equal({1235.0, 1245, 1255, 1265, 1275, 1285, 1295}, vertical.Select(Function(l) Math.Round(l.StartPoint.X, 9)))
+        Assert.Equal({1240.0, 1250, 1260, 1270, 1280, 1290}, vertical.Select(Function(l) Math.Round(l.StartPoint.X, 9)))
         Assert.All(vertical, Sub(l) Assert.Equal({2000.0, 2050.0}, {l.StartPoint.Y, Math.Round(l.EndPoint.Y, 9)}))
         Assert.All(lines, Sub(l) Assert.Equal("GRIDX", l.Layer))
         Assert.Equal({"N 2000.00", "N 2010.00", "N 2020.00", "N 2030.00", "N 2040.00"}, Texts())
@@ -61,9 +61,9 @@ Public Class GridTests
         Assert.True(ActiveDb().Table(ActiveDb().TextStyleTableId).Has("GRIDTEXT"))
 
         Grid(Fill("10", "TB"), Window)
-        Assert.Equal(14, Texts().Count)
-        Assert.Equal(2, Texts().Where(Function(t) t = "E 1235.00").Count())
-        Assert.Contains("E 1295.00", Texts())
+        Assert.Equal(12, Texts().Count)
+        Assert.Equal(2, Texts().Where(Function(t) t = "E 1240.00").Count())
+        Assert.Contains("E 1290.00", Texts())
     End Sub
 
     <Fact>
@@ -72,7 +72,7 @@ Public Class GridTests
         Grid(Fill("10"), Window)
         Grid(Fill("10", replace:=True), "5,5" & vbLf & "25,25" & vbLf)
         Assert.DoesNotContain(Entities().OfType(Of Line)(), Function(l) l.StartPoint.Y >= 2000)
-        Assert.Equal({"N 5.00", "N 15.00"}, Texts())
+        Assert.Equal({"N 10.00", "N 20.00"}, Texts())
 
         Grid(Fill("10", replace:=False), Window)
         Assert.Equal(7, Texts().Count)
@@ -85,6 +85,24 @@ Public Class GridTests
         Grid(Fill("0"), Window, messages)
         Assert.Contains(messages, Function(m) m.Contains("Error: Spacing cannot be zero!"))
         Assert.Empty(Entities())
+    End Sub
+
+    <Fact>
+    Public Sub UnreadableSpacingOrCancelledCornerDrawsNothing()
+        NewDrawing()
+        Dim messages As New List(Of String)
+        ' The message comes first; the dialog stays open, so the spacing can be put right.
+        Grid(Sub(f)
+                 Fill("10")(f)
+                 Ctl(Of TextBox)(f, "tbYSpacing").Text = "ten"
+                 Ctl(Of Button)(f, "btnSelectWindow").PerformClick()
+                 Ctl(Of TextBox)(f, "tbYSpacing").Text = "10"
+             End Sub, Window, messages)
+        Assert.Contains(messages, Function(m) m.Contains("ten"))
+        Assert.Equal(5, Texts().Count)
+        Grid(Fill("10", replace:=False), "*Cancel*" & vbLf)
+        Grid(Fill("10", replace:=False), "5,5" & vbLf & "*Cancel*" & vbLf)
+        Assert.Equal(5, Texts().Count)
     End Sub
 
     <Fact>
