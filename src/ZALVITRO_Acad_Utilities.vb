@@ -113,30 +113,32 @@ Public Module ZALVITRO_Acad_Utilities
         Dim curDoc As Document
         curDoc = Application.DocumentManager.MdiActiveDocument
 
-        curDoc.LockDocument()
+        Using curDoc.LockDocument()
 
-        Try
-            Dim db As Database
-            Dim ltRec As LayerTableRecord
-            db = curDoc.Database
-            Using trx As Transaction = db.TransactionManager.StartTransaction()
-                Dim lt As LayerTable = DirectCast(trx.GetObject(db.LayerTableId, OpenMode.ForRead), LayerTable)
-                For Each layObjId As ObjectId In lt
-                    ltRec = DirectCast(trx.GetObject(layObjId, OpenMode.ForWrite), LayerTableRecord)
-                    If layername.ToUpper = ltRec.Name.ToUpper Then
-                        bYetExists = True
-                        Exit For
-                    End If
-                Next
-                ' Nothing was changed, so the transaction is rolled back rather than committed.
-                trx.Abort()
+            Try
+                Dim db As Database
+                Dim ltRec As LayerTableRecord
+                db = curDoc.Database
+                Using trx As Transaction = db.TransactionManager.StartTransaction()
+                    Dim lt As LayerTable = DirectCast(trx.GetObject(db.LayerTableId, OpenMode.ForRead), LayerTable)
+                    For Each layObjId As ObjectId In lt
+                        ' The table also yields erased records; they are opened and skipped.
+                        ltRec = DirectCast(trx.GetObject(layObjId, OpenMode.ForWrite, True), LayerTableRecord)
+                        If layername.ToUpper = ltRec.Name.ToUpper And Not ltRec.IsErased Then
+                            bYetExists = True
+                            Exit For
+                        End If
+                    Next
+                    ' Nothing was changed, so the transaction is rolled back rather than committed.
+                    trx.Abort()
 
-            End Using
+                End Using
 
-        Catch ex As Autodesk.AutoCAD.Runtime.Exception
+            Catch ex As Autodesk.AutoCAD.Runtime.Exception
 
 
-        End Try
+            End Try
+        End Using
         DoesLayerExist = bYetExists
     End Function
 
@@ -148,6 +150,7 @@ Public Module ZALVITRO_Acad_Utilities
         Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim TextStyleObjId = New ObjectId
         TextStyleObjId = Nothing
+        Dim docLock As DocumentLock = Nothing
         Try
             Dim bigFont As String
             bigFont = TORRAVIOTextStyle.Font
@@ -164,7 +167,7 @@ Public Module ZALVITRO_Acad_Utilities
                 bigFont = bigFont.Substring(0, bigFont.Length - 4)
             End If
 
-            acDoc.LockDocument()
+            docLock = acDoc.LockDocument()
             Using acTrans As Transaction = acDoc.Database.TransactionManager.StartTransaction()
                 Dim acTextStyleTbl As TextStyleTable
                 acTextStyleTbl = acTrans.GetObject(acDoc.Database.TextStyleTableId, OpenMode.ForWrite)
@@ -214,7 +217,7 @@ Public Module ZALVITRO_Acad_Utilities
                 MessageBox.Show("Error creating text style.")
             End If
         Finally
-            acDoc.LockMode(False)
+            If docLock IsNot Nothing Then docLock.Dispose()
         End Try
 
         TORRAVIOTextStyle.AcadTextStyleID = TextStyleObjId
@@ -301,10 +304,10 @@ Public Module ZALVITRO_Acad_Utilities
 
         For Each actDoc As Document In docM
 
-            ' System variables come from the active document, so these two values describe that
-            ' document at loop time, not necessarily actDoc.
-            Dim DwgTitled As Object = Application.GetSystemVariable("DWGTITLED")
-            Dim DWGModified As Integer = Convert.ToInt32(Application.GetSystemVariable("DBMOD"))
+            ' Read through actDoc's own COM document, so the two values describe actDoc even when
+            ' another document is active.
+            Dim DwgTitled As Object = actDoc.GetAcadDocument.GetVariable("DWGTITLED")
+            Dim DWGModified As Integer = Convert.ToInt32(actDoc.GetAcadDocument.GetVariable("DBMOD"))
             ' !!!! DBMOD changes after every Command   
 
             If actDoc.Name.ToUpper.Contains(dwgname.ToUpper) Then
@@ -360,12 +363,13 @@ Public Module ZALVITRO_Acad_Utilities
             Using trans = pBaseDB.TransactionManager.StartTransaction()
                 ptnBase = pBaseDB.Insbase
             End Using
-            pBaseDB = Nothing
             Return ptnBase
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             MsgBox(ex.Message)
         Catch ex As System.Exception
             MsgBox(ex.Message)
+        Finally
+            pBaseDB.Dispose()
         End Try
 
         Return Nothing
@@ -1014,7 +1018,7 @@ Public Module ZALVITRO_Acad_Utilities
     ''' </summary>
     Public Function getDWGlayerlist() As List(Of ZALVITRO_Layers)
         Dim doc As Document = Application.DocumentManager.MdiActiveDocument
-        doc.LockDocument()
+        Dim docLock As DocumentLock = doc.LockDocument()
 
         Try
             Dim db As Database = doc.Database
@@ -1038,8 +1042,9 @@ Public Module ZALVITRO_Acad_Utilities
                     ' DoEvents keeps the user interface responsive while large layer tables are
                     ' walked.
                     Windows.Forms.Application.DoEvents()
-                    ltRec = DirectCast(trx.GetObject(layID, OpenMode.ForWrite), LayerTableRecord)
-                    If ltRec.IsUsed = True Then
+                    ' The table also yields erased records; they are opened and skipped.
+                    ltRec = DirectCast(trx.GetObject(layID, OpenMode.ForWrite, True), LayerTableRecord)
+                    If ltRec.IsUsed = True And Not ltRec.IsErased Then
                         Dim templayer As New ZALVITRO_Layers
                         templayer.Name = ltRec.Name
                         templayer.Description = ltRec.Description
@@ -1074,7 +1079,7 @@ Public Module ZALVITRO_Acad_Utilities
             MsgBox(ex.Message)
         Finally
             Try
-                doc.LockMode(False)
+                docLock.Dispose()
 
             Catch ex As Autodesk.AutoCAD.Runtime.Exception
             Catch ex2 As System.Exception
@@ -1127,7 +1132,7 @@ Public Module ZALVITRO_Acad_Utilities
     ''' </summary>
     Public Function GetLayerByName(name As String) As LayerTableRecord
         Dim doc As Document = Application.DocumentManager.MdiActiveDocument
-        doc.LockDocument()
+        Dim docLock As DocumentLock = doc.LockDocument()
         Dim ltRec1 As LayerTableRecord = Nothing
         Try
 
@@ -1140,9 +1145,10 @@ Public Module ZALVITRO_Acad_Utilities
 
                 For Each layID As ObjectId In lt
 
-                    ltRec = DirectCast(trx.GetObject(layID, OpenMode.ForWrite), LayerTableRecord)
+                    ' The table also yields erased records; they are opened and skipped.
+                    ltRec = DirectCast(trx.GetObject(layID, OpenMode.ForWrite, True), LayerTableRecord)
 
-                    If ltRec.Name.ToUpper = name.ToUpper Then
+                    If ltRec.Name.ToUpper = name.ToUpper And Not ltRec.IsErased Then
                         ltRec1 = ltRec
                         Exit For
                     End If
@@ -1156,7 +1162,7 @@ Public Module ZALVITRO_Acad_Utilities
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
 
         Finally
-            doc.LockMode(False)
+            docLock.Dispose()
 
         End Try
         Return ltRec1
@@ -1169,7 +1175,7 @@ Public Module ZALVITRO_Acad_Utilities
         Dim curDoc As Document = Application.DocumentManager.MdiActiveDocument
         Using DocLock As DocumentLock = curDoc.LockDocument
             Using trx As Transaction = curDoc.Database.TransactionManager.StartTransaction
-                Dim ent As Entity = DirectCast(trx.GetObject(id, OpenMode.ForWrite), Entity)
+                Dim ent As Entity = DirectCast(trx.GetObject(id, OpenMode.ForRead), Entity)
                 layer = ent.Layer
             End Using
         End Using
@@ -1255,9 +1261,9 @@ Public Module ZALVITRO_Acad_Utilities
         ang1 = AngleFromXAxis(ptPrev, ptCenter)
         ang2 = AngleFromXAxis(ptCenter, ptNext)
 
-        ' This is the plain mean of the two angles. 0° and 90° give 45°. Directions on both sides
-        ' of 0° average through 180°: 350° and 10° give 180°.
-        ang3 = R2D(ang1 + 0.5 * (ang2 - ang1))
+        ' Half the turn from the first direction to the second, taken the short way round. 0° and
+        ' 90° give 45°. Directions on both sides of 0° bisect through 0°: 350° and 10° give 360°.
+        ang3 = R2D(ang1 + 0.5 * Math.IEEERemainder(ang2 - ang1, 2 * Math.PI))
         If forceRightSideUp = True Then
             ' Turns upside-down directions the other way for labels: 135 becomes 315. Because 180
             ' is added without wrapping, results can go above 360; for example, 269.5 becomes
@@ -1283,7 +1289,7 @@ Public Module ZALVITRO_Acad_Utilities
         Using DocLock As DocumentLock = curDoc.LockDocument
             Using trx As Transaction = curDoc.Database.TransactionManager.StartTransaction
                 For Each oid As ObjectId In all_oids
-                    Dim ent As Entity = DirectCast(trx.GetObject(oid, OpenMode.ForWrite), Entity)
+                    Dim ent As Entity = DirectCast(trx.GetObject(oid, OpenMode.ForRead), Entity)
 
                     acTyVals = If(ent.XData Is Nothing, Nothing, ent.XData.AsArray)
 
@@ -1302,8 +1308,8 @@ Public Module ZALVITRO_Acad_Utilities
 
     ''' <summary>
     ''' Returns one string per object, in the order of all_oids. It is "" when the object has no
-    ''' XData for appnamestr, and otherwise the value of the third XData item. Nothing is changed,
-    ''' and the transaction ends without commit.
+    ''' XData for appnamestr or no third XData item, and otherwise the value of the third item.
+    ''' Nothing is changed, and the transaction ends without commit.
     ''' </summary>
     Public Function GetXdata_NET_Str(appnamestr As String, all_oids As ObjectIdCollection) As List(Of String)
 
@@ -1315,14 +1321,16 @@ Public Module ZALVITRO_Acad_Utilities
         Using DocLock As DocumentLock = curDoc.LockDocument
             Using trx As Transaction = curDoc.Database.TransactionManager.StartTransaction
                 For Each oid As ObjectId In all_oids
-                    Dim ent As Entity = DirectCast(trx.GetObject(oid, OpenMode.ForWrite), Entity)
+                    Dim ent As Entity = DirectCast(trx.GetObject(oid, OpenMode.ForRead), Entity)
                     acRb = ent.GetXDataForApplication(appnamestr)
                     If acRb IsNot Nothing Then
                         Dim acTyVals() As TypedValue = acRb.AsArray
                         If acTyVals IsNot Nothing Then
                             Try
                                 xdatastr.Add(acTyVals(2).Value.ToString)
-                            Catch ex As Autodesk.AutoCAD.Runtime.Exception
+                            Catch ex As System.Exception
+                                ' Only the application name was written, for an empty value.
+                                xdatastr.Add("")
                             End Try
 
                         End If
@@ -1389,10 +1397,10 @@ Public Module ZALVITRO_Acad_Utilities
             Autodesk.AutoCAD.DatabaseServices.HostApplicationServices.Current.FindFile(Filename,
                                                                                        db,
                                                                                        FindFileHint.Default)
-            doc.LockDocument()
-
-            ' Load all linetypes from the file that was found
-            db.LoadLineTypeFile("*", fileFound)
+            Using doc.LockDocument()
+                ' Load all linetypes from the file that was found
+                db.LoadLineTypeFile("*", fileFound)
+            End Using
             Return True
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             ' Check if the file could not be found
@@ -1422,14 +1430,14 @@ Public Module ZALVITRO_Acad_Utilities
 
     ''' <summary>
     ''' Returns 256 entries, so the list index always equals ColorNumber. Entry 0 is labelled
-    ''' "ByLayer", 1 to 7 carry names, and 8 to 255 are named by their number. The RGB fields are
+    ''' "ByBlock", 1 to 7 carry names, and 8 to 255 are named by their number. The RGB fields are
     ''' left at zero.
     ''' </summary>
     Public Function LoadAcadColors() As List(Of LayerColor)
         Dim colors As New List(Of LayerColor)
         Dim newcolor As New LayerColor
         newcolor.ColorNumber = 0
-        newcolor.Name = "ByLayer"
+        newcolor.Name = "ByBlock"
         colors.Add(newcolor)
         newcolor = New LayerColor
         newcolor.ColorNumber = 1
@@ -1531,12 +1539,8 @@ Public Module ZALVITRO_Acad_Utilities
 
         Dim resBuf As ResultBuffer =
                     New ResultBuffer(New TypedValue(xdataType(0), xdata(0)),
-                                     New TypedValue(xdataType(0), xdata(0)),
-                                     New TypedValue(xdataType(1), xdata(0)),
                                      New TypedValue(xdataType(1), xdata(1)),
-                                     New TypedValue(xdataType(2), xdata(0)),
                                      New TypedValue(xdataType(2), xdata(2)),
-                                     New TypedValue(xdataType(3), xdata(0)),
                                      New TypedValue(xdataType(3), xdata(3)))
 
         Using acTrans As Transaction = db.TransactionManager.StartTransaction

@@ -83,7 +83,7 @@ Public Class ZALVITRO_Layers
         Try
             oLayerTable = CType(oTrans.GetObject(oDb.LayerTableId, OpenMode.ForRead, False), LayerTable)
             For Each oLayerId As ObjectId In oLayerTable
-                oLayerRec = CType(oTrans.GetObject(oLayerId, OpenMode.ForWrite), LayerTableRecord)
+                oLayerRec = CType(oTrans.GetObject(oLayerId, OpenMode.ForWrite, True), LayerTableRecord)
                 ' Layer table enumeration also yields erased records, so those are skipped.
                 If oLayerRec.Name.ToUpper().Equals(strName.ToUpper()) And Not oLayerRec.IsErased Then
                     bExists = True

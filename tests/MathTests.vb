@@ -30,6 +30,8 @@ Public Class MathTests
         Dim up As New Point3d(0, 1, 0)
         Assert.Equal(315.0, CDbl(GetTangentAngleAtPoint(New Point3d(0, 0, 0), up, New Point3d(-1, 1, 0), True)), 9)
         Assert.Equal(Math.PI / 4, CDbl(GetTangentAngleAtPoint(New Point3d(0, 0, 0), New Point3d(1, 0, 0), New Point3d(1, 1, 0), False, True)), 9)
+        ' Directions either side of 0 degrees (315 and 45) bisect along +X.
+        Assert.Equal(1.0, Math.Cos(CDbl(GetTangentAngleAtPoint(New Point3d(0, 1, 0), New Point3d(1, 0, 0), New Point3d(2, 1, 0), False, True))), 9)
         Assert.Equal("45.00", AngleToString(Math.PI / 4, AngularUnitFormat.Degrees, 2))
         Dim p As New Point3d(1, 2, 3)
         Assert.Equal(New Point3d(9, 2, 3), SetXAtPoint(p, 9))

@@ -45,6 +45,32 @@ Public Class UtilityTests
         Assert.Null(GetLayerByName("NOPE"))
         Dim line = DrawLine(Pt(0, 0), Pt(1, 1), "PIPE", Nothing, True)
         Assert.Equal("PIPE", GetLayerFromObjectID(line.ObjectId))
+        EditLayerState(Layer("PIPE").ObjectId, ZALVITRO_Enums.LayerLockType.Lock)
+        Assert.Equal("PIPE", GetLayerFromObjectID(line.ObjectId))
+        Assert.Equal(0, Locks())
+    End Sub
+
+    <Fact>
+    Public Sub ErasedLayerRecordsAreSkipped()
+        NewDrawing()
+        Dim gone = CreateLayer("GONE", 1)
+        Using tr = ActiveDb().TransactionManager.StartTransaction()
+            tr.GetObject(gone.ObjectId, OpenMode.ForWrite).Erase()
+            tr.Commit()
+        End Using
+        Dim messages As New List(Of String)
+        Host.Run("", Sub()
+                         Assert.False(DoesLayerExist("GONE"))
+                         ' The name is free again: a new record comes after the erased one.
+                         DrawLine(Pt(0, 0), Pt(1, 0), "GONE", Nothing, True)
+                         Assert.True(DoesLayerExist("GONE"))
+                         Assert.False(GetLayerByName("gone").IsErased)
+                         Assert.Equal({"0", "GONE"}, getDWGlayerlist().Select(Function(l) l.Name))
+                         Using tr = ActiveDb().TransactionManager.StartTransaction()
+                             Assert.True(New ZALVITRO_Layers().LayerExists(ActiveDb(), tr, "GONE"))
+                         End Using
+                     End Sub, messages)
+        Assert.Empty(messages)
     End Sub
 
     <Fact>
@@ -84,13 +110,14 @@ Public Class UtilityTests
         Assert.Equal({"0", "ALPHA", "ZED"}, list.Select(Function(l) l.Name))
         Assert.Equal({"0", "ALPHA", "ZED"}, ViewportLayers.Select(Function(l) l.LayerName))
         Assert.Equal({"0", "ALPHA", "ZED"}, AreaMapViewportLayers.Select(Function(l) l.LayersName))
+        Assert.Equal(0, Locks())
     End Sub
 
     <Fact>
     Public Sub AcadColorsHave256Entries()
         Dim colors = LoadAcadColors()
         Assert.Equal(256, colors.Count)
-        Assert.Equal("ByLayer", colors(0).Name)
+        Assert.Equal("ByBlock", colors(0).Name)
         Assert.Equal("White", colors(7).Name)
         Assert.Equal("8", colors(8).Name)
         Assert.Equal(255, colors(255).ColorNumber)
@@ -129,6 +156,7 @@ Public Class UtilityTests
 
         Assert.True(CreateTextStyle2("GRIDTEXT", "ROMANS"))
         Assert.False(CreateTextStyle2("gridtext", "ROMANS"))
+        Assert.Equal(0, Locks())
     End Sub
 
     <Fact>
@@ -221,9 +249,10 @@ Public Class UtilityTests
         ' An empty third value writes only the application name.
         Assert.True(SetXdata_NET(types, {"APPY", "x", "", "z"}, New ObjectIdCollection From {plain.ObjectId}))
         Assert.Single(plain.GetXDataForApplication("APPY").AsArray())
+        Assert.Equal({""}, GetXdata_NET_Str("APPY", New ObjectIdCollection From {plain.ObjectId}))
 
         SetxData(types, {"BSDI_LD_052412", "p", "q", "r"}, plain)
-        Assert.Equal("BSDI_LD_052412", GetLDXData(DirectCast(plain, Entity))(0).Value)
+        Assert.Equal({"1001 BSDI_LD_052412", "1000 p", "1000 q", "1000 r"}, GetLDXData(DirectCast(plain, Entity)).Select(Function(v) v.TypeCode & " " & CStr(v.Value)))
         Assert.Null(GetLDXData(DirectCast(a, Entity)))
 
         Dim messages As New List(Of String)
@@ -246,7 +275,11 @@ Public Class UtilityTests
         Assert.True(SetXdata_NET(types, {"APPX", "a", "b", "c"}, New ObjectIdCollection From {a.ObjectId, b.ObjectId}))
         EditLayerState(Layer("SHUT").ObjectId, ZALVITRO_Enums.LayerLockType.Lock)
         Assert.False(SetXdata_NET(types, {"APPX", "a", "changed", "c"}, New ObjectIdCollection From {a.ObjectId, b.ObjectId}))
-        Assert.Equal({"b", "b"}, {a, b}.Select(Function(o) o.GetXDataForApplication("APPX").AsArray()(2).Value))
+        ' Read-only lookups still read the locked layer's object.
+        Assert.Equal({"b", "b"}, GetXdata_NET_Str("APPX", New ObjectIdCollection From {a.ObjectId, b.ObjectId}))
+        Dim messages As New List(Of String)
+        Host.Run("", Sub() GetXdata_NET(types, Nothing, New ObjectIdCollection From {b.ObjectId}), messages)
+        Assert.Equal(4, messages.Count)
         Assert.False(EraseAllbyAppname("APPX"))
         Assert.Equal(2, Entities().Count)
     End Sub
@@ -307,6 +340,7 @@ Public Class UtilityTests
         Dim loaded As Boolean
         Host.Run("", Sub() loaded = LoadLinetypes(lin))
         Assert.True(loaded)
+        Assert.Equal(0, Locks())
         Dim listed = ReadLinetypes().Select(Function(l) l.Name & "=" & l.Description).ToList()
         Assert.Contains("DASHED2=Dashed __ __ __", listed)
         Assert.Contains("CENTERX=Center ____ _ ____", listed)
@@ -358,12 +392,20 @@ Public Class UtilityTests
         Assert.False(IsOpen(readOnlyDoc))
         Assert.False(File.Exists(readOnlyDoc.Name))
 
+        ' A drawing in the background is judged by its own state, not the active drawing's.
+        Dim background = OpenDrawing("BackPlan")
+        DrawLine(Pt(0, 0), Pt(1, 1), "0")
+        NewDrawing()
+        closeDWG("BackPlan")
+        Assert.False(IsOpen(background))
+        Assert.True(File.Exists(background.Name))
+
         Dim untitled = NewDrawing()
         DrawLine(Pt(0, 0), Pt(1, 1), "0")
         closeDWG(untitled.Name)
         Assert.False(IsOpen(untitled))
         Assert.False(File.Exists(untitled.Name))
-        For Each d In {saved, modified}
+        For Each d In {saved, modified, background}
             File.Delete(d.Name)
         Next
     End Sub

@@ -10,16 +10,9 @@ Namespace Global.Autodesk.AutoCAD.ApplicationServices.Core
     Public NotInheritable Class Application
         Public Shared ReadOnly Property DocumentManager As New DocumentCollection()
 
-        ''' <summary>Answers for the active document: DWGTITLED is 1 once it has a file, DBMOD non-zero after a committed change.</summary>
+        ''' <summary>Answers for the active document, as its COM document does.</summary>
         Public Shared Function GetSystemVariable(name As String) As Object
-            Dim db = DocumentManager.MdiActiveDocument.Database
-            Select Case name.ToUpperInvariant()
-                Case "DWGTITLED"
-                    Return CShort(If(db.FileName Is Nothing, 0, 1))
-                Case "DBMOD"
-                    Return CShort(If(db.Modified, 1, 0))
-            End Select
-            Throw New Runtime.Exception(Runtime.ErrorStatus.InvalidInput)
+            Return DocumentManager.MdiActiveDocument.GetAcadDocument().GetVariable(name)
         End Function
     End Class
 

@@ -420,6 +420,7 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
     End Class
 
     Public Class Database
+        Implements IDisposable
         Private _nextHandle As Long = &H10
         Public ReadOnly Property TransactionManager As TransactionManager
         Public ReadOnly Property LayerTableId As ObjectId
@@ -532,6 +533,10 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
 
         ''' <summary>The whole file was read by ReadDwgFile, so nothing stays open.</summary>
         Public Sub CloseInput(closeFile As Boolean)
+        End Sub
+
+        ''' <summary>The drawing is held in memory only, so there is nothing else to release.</summary>
+        Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
 
         Friend Sub SaveAs(fileName As String)

@@ -6,11 +6,24 @@ Imports Autodesk.AutoCAD.Interop.Common
 Namespace Global.Autodesk.AutoCAD.Interop
 
     Public Class AcadDocument
+        Private ReadOnly _db As Database
         Public ReadOnly Property Linetypes As AcadLineTypes
 
         Friend Sub New(db As Database)
+            _db = db
             Linetypes = New AcadLineTypes(db)
         End Sub
+
+        ''' <summary>Answers for this document: DWGTITLED is 1 once it has a file, DBMOD non-zero after a committed change.</summary>
+        Public Function GetVariable(name As String) As Object
+            Select Case name.ToUpperInvariant()
+                Case "DWGTITLED"
+                    Return CShort(If(_db.FileName Is Nothing, 0, 1))
+                Case "DBMOD"
+                    Return CShort(If(_db.Modified, 1, 0))
+            End Select
+            Throw New COMException("Invalid argument", &H80070057)
+        End Function
     End Class
 
 End Namespace
