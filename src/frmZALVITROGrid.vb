@@ -134,11 +134,11 @@ Public Class frmZALVITROGrid
                 ZALVITRO_Acad_Utilities.AddRegAppTableRec("ZALVITRO_APP010124GRID")
             End Using
             If acPntVar2 Is Nothing Then Exit Sub
-            Dim xSP As Double = CDbl(tbXSpacing.Text.ToString)
-            Dim ySP As Double = CDbl(tbYSpacing.Text.ToString)
-            Dim ht2 As Double = CDbl(tbHeight.Text.ToString)
-            strTextLayer = tbTextLayer.Text.ToString
-            strLayer = tbGridLayer.Text.ToString
+            Dim xSP As Double = CDbl(tbXSpacing.Text)
+            Dim ySP As Double = CDbl(tbYSpacing.Text)
+            Dim ht2 As Double = CDbl(tbHeight.Text)
+            strTextLayer = tbTextLayer.Text
+            strLayer = tbGridLayer.Text
             If ZALVITRO_Acad_Utilities.DoesLayerExist(strTextLayer) = False Then
                 ZALVITRO_Acad_Utilities.CreateLayer(strTextLayer, 0, "Continuous")
             End If
@@ -153,34 +153,32 @@ Public Class frmZALVITROGrid
                 Exit Sub
             End If
 
-            ' These names do not match their content: "upperLeft" holds the first pick (prompted
-            ' as lower left) and "upperRight" the second pick.
-            Dim upperLeftx As Double = acPntVar.x
-            Dim upperLefty As Double = acPntVar.y
+            Dim lowerLeftx As Double = acPntVar.x
+            Dim lowerLefty As Double = acPntVar.y
             Dim upperRightx As Double = acPntVar2.x
             Dim upperRighty As Double = acPntVar2.y
             Dim lowerRightx As Double = acPntVar2.x
             Dim lowerRighty As Double = acPntVar.y
-            Dim lowerLeftx As Double = acPntVar.x
-            Dim lowerLefty As Double = acPntVar2.y
+            Dim upperLeftx As Double = acPntVar.x
+            Dim upperLefty As Double = acPntVar2.y
 
             ' Abs makes both spans positive, so the grid always runs from the first pick in the
             ' directions passed to PolarPoint, whichever way the second corner lies.
             Dim xPos As Double = Math.Abs(acPntVar2.x - acPntVar.x)
             Dim yPos As Double = Math.Abs(acPntVar2.y - acPntVar.y)
 
-            Dim acHoriBase1 As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(New Point3d(upperLeftx, upperLefty, 0.0), 0.0, 0.0)
-            Dim acHoriBase2 As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(New Point3d(upperLeftx, upperLefty, 0.0), 0.0, xPos)
+            Dim acHoriBase1 As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(New Point3d(lowerLeftx, lowerLefty, 0.0), 0.0, 0.0)
+            Dim acHoriBase2 As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(New Point3d(lowerLeftx, lowerLefty, 0.0), 0.0, xPos)
 
-            Dim acVertBase1 As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(New Point3d(upperLeftx, upperLefty, 0.0), 0.0, 0.0)
-            Dim acVertBase2 As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(New Point3d(upperLeftx, upperLefty, 0.0), Math.PI / 2, yPos)
+            Dim acVertBase1 As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(New Point3d(lowerLeftx, lowerLefty, 0.0), 0.0, 0.0)
+            Dim acVertBase2 As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(New Point3d(lowerLeftx, lowerLefty, 0.0), Math.PI / 2, yPos)
 
             ' Find first horizontal offset
             ' The first line snaps up to a multiple of the spacing. For example, start y 1234.5
             ' with spacing 250 gives Ceiling(4.938) = 5, so the offset is 1250 - 1234.5 = 15.5 and
             ' lines fall at 1250, 1500 and so on. A start already on a multiple gives offset 0, and
             ' the first line lies on the edge.
-            yOffset = Math.Ceiling(upperLefty / ySP) * ySP - upperLefty
+            yOffset = Math.Ceiling(lowerLefty / ySP) * ySP - lowerLefty
 
             ' Track created entities for rollback
             Dim createdEntityIds As New List(Of ObjectId)
@@ -280,7 +278,7 @@ Public Class frmZALVITROGrid
                 ' Find first vertical offset
                 ' yOffset is reused here for the x direction, snapping up to a multiple of the x
                 ' spacing as the northings do.
-                yOffset = Math.Ceiling(upperLeftx / xSP) * xSP - upperLeftx
+                yOffset = Math.Ceiling(lowerLeftx / xSP) * xSP - lowerLeftx
 
                 ' Draw first vertical line
                 acVert1 = ZALVITRO_Acad_Utilities.PolarPoint(acVertBase1, 0, yOffset)
