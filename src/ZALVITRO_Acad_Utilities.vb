@@ -24,10 +24,10 @@ Public Module ZALVITRO_Acad_Utilities
             Dim regTbl As RegAppTable = TryCast(tr.GetObject(db.RegAppTableId, OpenMode.ForRead), RegAppTable)
             If Not regTbl.Has(appName) Then
                 regTbl.UpgradeOpen()
-                Dim ltr As New RegAppTableRecord()
-                ltr.Name = appName
-                regTbl.Add(ltr)
-                tr.AddNewlyCreatedDBObject(ltr, True)
+                Dim regAppRec As New RegAppTableRecord()
+                regAppRec.Name = appName
+                regTbl.Add(regAppRec)
+                tr.AddNewlyCreatedDBObject(regAppRec, True)
                 tr.Commit()
             End If
         End Using
@@ -149,22 +149,21 @@ Public Module ZALVITRO_Acad_Utilities
     Public Function CreateTextStyle(ByRef TORRAVIOTextStyle As ZALVITRO_TextStyle, SF As Double, Optional setActive As Boolean = True) As ObjectId
         Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim TextStyleObjId = New ObjectId
-        TextStyleObjId = Nothing
         Dim docLock As DocumentLock = Nothing
         Try
-            Dim bigFont As String
-            bigFont = TORRAVIOTextStyle.Font
+            Dim fontName As String
+            fontName = TORRAVIOTextStyle.Font
             ' FontDescriptor wants the bare font name. "romans.shx" becomes "romans", and
             ' "C:\Windows\Fonts\arial.ttf" becomes "arial".
-            If bigFont.ToLower.EndsWith(".shx") = True Then
-                bigFont = bigFont.Substring(0, TORRAVIOTextStyle.Font.Length - 4)
+            If fontName.ToLower.EndsWith(".shx") = True Then
+                fontName = fontName.Substring(0, TORRAVIOTextStyle.Font.Length - 4)
             End If
-            If bigFont.ToLower.EndsWith(".ttf") = True Then
+            If fontName.ToLower.EndsWith(".ttf") = True Then
                 ' take the file name after the last backslash, whatever its length
-                If bigFont.IndexOf("\") <> -1 Then
-                    bigFont = bigFont.Substring(bigFont.LastIndexOf("\") + 1)
+                If fontName.IndexOf("\") <> -1 Then
+                    fontName = fontName.Substring(fontName.LastIndexOf("\") + 1)
                 End If
-                bigFont = bigFont.Substring(0, bigFont.Length - 4)
+                fontName = fontName.Substring(0, fontName.Length - 4)
             End If
 
             docLock = acDoc.LockDocument()
@@ -178,7 +177,7 @@ Public Module ZALVITRO_Acad_Utilities
                     ' The descriptor is rebuilt only when the font file changed. A style that
                     ' keeps its font keeps its existing descriptor.
                     If acTextStyleTblRec.FileName <> TORRAVIOTextStyle.Font Then
-                        acTextStyleTblRec.Font = New Autodesk.AutoCAD.GraphicsInterface.FontDescriptor(bigFont, False, False, 0, 0)
+                        acTextStyleTblRec.Font = New Autodesk.AutoCAD.GraphicsInterface.FontDescriptor(fontName, False, False, 0, 0)
                         acTextStyleTblRec.FileName = TORRAVIOTextStyle.Font
                     End If
                     acTextStyleTblRec.ObliquingAngle = D2R(TORRAVIOTextStyle.Oblique)
@@ -192,7 +191,7 @@ Public Module ZALVITRO_Acad_Utilities
                     acTextStyleTblRec = New TextStyleTableRecord
                     acTextStyleTblRec.Name = TORRAVIOTextStyle.Name
                     acTextStyleTblRec.Font =
-                            New Autodesk.AutoCAD.GraphicsInterface.FontDescriptor(bigFont, False, False, 0, 0)
+                            New Autodesk.AutoCAD.GraphicsInterface.FontDescriptor(fontName, False, False, 0, 0)
                     acTextStyleTblRec.FileName = TORRAVIOTextStyle.Font
                     acTextStyleTblRec.ObliquingAngle = D2R(TORRAVIOTextStyle.Oblique)
                     acTextStyleTblRec.TextSize = TORRAVIOTextStyle.Height * SF
@@ -382,8 +381,7 @@ Public Module ZALVITRO_Acad_Utilities
     Public Function getAllVertices(ent As Polyline) As Point2dCollection
 
         Try
-            Dim Points As Point2dCollection = Nothing
-            Points = New Point2dCollection
+            Dim Points As New Point2dCollection
             Dim pt As Point2d
             For i As Integer = 0 To ent.NumberOfVertices - 1
                 pt = ent.GetPoint2dAt(i)
@@ -406,7 +404,7 @@ Public Module ZALVITRO_Acad_Utilities
                    Optional isClosed As Boolean = False,
                    Optional Mspace As Boolean = False,
                    Optional spline As Boolean = False) As DBObject
-        Dim resultId As DBObject = Nothing
+        Dim drawnObject As DBObject = Nothing
         Dim curDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim curDB As Database = curDoc.Database
 
@@ -444,7 +442,7 @@ Public Module ZALVITRO_Acad_Utilities
                     trx.AddNewlyCreatedDBObject(newPolyline, True)
                     trx.Commit()
 
-                    resultId = newPolyline
+                    drawnObject = newPolyline
                 Catch ex As Autodesk.AutoCAD.Runtime.Exception
                     MsgBox(ex.Message)
                     Return Nothing
@@ -452,7 +450,7 @@ Public Module ZALVITRO_Acad_Utilities
 
 
             End Using
-            Return resultId
+            Return drawnObject
         End Using
     End Function
 
@@ -465,7 +463,7 @@ Public Module ZALVITRO_Acad_Utilities
                    Optional isClosed As Boolean = False,
                    Optional Mspace As Boolean = False,
                    Optional spline As Boolean = False) As DBObject
-        Dim resultId As DBObject = Nothing
+        Dim drawnObject As DBObject = Nothing
         Dim curDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim curDB As Database = curDoc.Database
         Dim blkTblRec As BlockTableRecord
@@ -501,12 +499,12 @@ Public Module ZALVITRO_Acad_Utilities
                     Next
                     trx.Commit()
 
-                    resultId = newPolyline
+                    drawnObject = newPolyline
                 End If
             Catch ex As System.Exception
                 MsgBox(ex.Message, vbInformation + vbApplicationModal, "Error in AddLine")
             End Try
-            Return resultId
+            Return drawnObject
         End Using
     End Function
 
@@ -521,7 +519,7 @@ Public Module ZALVITRO_Acad_Utilities
         Dim acDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim acCurDb As Database = acDoc.Database
         Dim acLine As Line = Nothing
-        Dim resultId As DBObject = Nothing
+        Dim drawnObject As DBObject = Nothing
         '  using document lock is important here.
         'if making a MDI app, then be aware that curDoc may not be the top published document. (e.g. selected explicitly via DocumentCollection.MdiActiveDocument.)
         '  in our case, our "application" is a doc-level IExtensionApplicaiton
@@ -560,7 +558,7 @@ Public Module ZALVITRO_Acad_Utilities
                     trx.AddNewlyCreatedDBObject(acLine, True)
                     trx.Commit()
 
-                    resultId = acLine
+                    drawnObject = acLine
                 Catch ex As System.Exception
                     MsgBox(ex.Message, vbInformation + vbApplicationModal, "Error in AddLine")
                 Finally
@@ -568,7 +566,7 @@ Public Module ZALVITRO_Acad_Utilities
                 End Try
             End Using
 
-            Return resultId
+            Return drawnObject
         End Using
     End Function
 
@@ -585,7 +583,7 @@ Public Module ZALVITRO_Acad_Utilities
                 Optional modelSpace As Boolean = False,
                 Optional cntTextLines As Integer = 1) As String
         Dim acDB As Database = Application.DocumentManager.MdiActiveDocument.Database
-        Dim sucess = True
+        Dim success = True
         Try
             Using acTrans As Transaction = acDB.TransactionManager.StartTransaction
                 ' The margin is half the box height split over the text lines. Example: minExt
@@ -651,9 +649,9 @@ Public Module ZALVITRO_Acad_Utilities
             If System.Diagnostics.Debugger.IsAttached = True Then
                 System.Diagnostics.Debugger.Break()
             End If
-            sucess = False
+            success = False
         End Try
-        Return sucess
+        Return success
     End Function
 
     ''' <summary>
@@ -696,7 +694,7 @@ Public Module ZALVITRO_Acad_Utilities
             Optional xdata As ResultBuffer = Nothing, Optional overrideTextAngle As Double = 0,
             Optional forceAcadAttachementType As AttachmentPoint = Nothing) As DBObject
 
-        Dim PL As DBObject
+        Dim textObject As DBObject
         Dim curDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim db As Database = curDoc.Database
 
@@ -728,12 +726,12 @@ Public Module ZALVITRO_Acad_Utilities
 
                 acText.XData = xdata
 
-                PL = blkTblRec.AppendEntity(acText).GetObject(OpenMode.ForRead)
+                textObject = blkTblRec.AppendEntity(acText).GetObject(OpenMode.ForRead)
                 trx.AddNewlyCreatedDBObject(acText, True)
                 curDoc.Editor.Regen()
                 trx.Commit()
 
-                Return PL
+                Return textObject
 
             End Using
         End Using
@@ -749,7 +747,7 @@ Public Module ZALVITRO_Acad_Utilities
         StyName As String, StyFont As String,
         Optional xdata As ResultBuffer = Nothing, Optional overrideTextAngle As Double = 0,
         Optional forceAcadAttachementType As AttachmentPoint = Nothing) As DBObject
-        Dim PL As DBObject
+        Dim textObject As DBObject
         Dim curDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim db As Database = curDoc.Database
         Dim bp As Point3d = pPoint
@@ -784,13 +782,13 @@ Public Module ZALVITRO_Acad_Utilities
                 acText.TextString = strText
 
                 acText.XData = xdata
-                PL = blkTblRec.AppendEntity(acText).GetObject(OpenMode.ForRead)
+                textObject = blkTblRec.AppendEntity(acText).GetObject(OpenMode.ForRead)
                 acTrans.AddNewlyCreatedDBObject(acText, True)
 
                 curDoc.Editor.Regen()
                 acTrans.Commit()
 
-                Return PL
+                Return textObject
 
             End Using
         End Using
@@ -844,11 +842,11 @@ Public Module ZALVITRO_Acad_Utilities
 
                 acText.TextString = strText
                 acText.XData = xdata
-                Dim PL = blkTblRec.AppendEntity(acText).GetObject(OpenMode.ForRead)
+                Dim textObject = blkTblRec.AppendEntity(acText).GetObject(OpenMode.ForRead)
                 trx.AddNewlyCreatedDBObject(acText, True)
                 trx.Commit()
 
-                Return PL
+                Return textObject
             End Using
         End Using
     End Function
@@ -951,7 +949,7 @@ Public Module ZALVITRO_Acad_Utilities
     Public Function GetActualTextWidth(strText As String, textStyle As ZALVITRO_TextStyle, SF As Double) As DBObject
         Dim curDoc As Document = Application.DocumentManager.MdiActiveDocument
         Dim db As Database = curDoc.Database
-        Dim PL As DBObject
+        Dim textObject As DBObject
 
         Using trx As Transaction = curDoc.TransactionManager.StartTransaction()
             Dim blkTbl As BlockTable = trx.GetObject(db.BlockTableId, OpenMode.ForRead)
@@ -969,14 +967,14 @@ Public Module ZALVITRO_Acad_Utilities
                 acText.Layer = textStyle.Layer
                 acText.Position = New Point3d(0, 0, 0)
                 acText.TextString = strText
-                PL = blkTblRec.AppendEntity(acText).GetObject(OpenMode.ForRead)
+                textObject = blkTblRec.AppendEntity(acText).GetObject(OpenMode.ForRead)
                 trx.AddNewlyCreatedDBObject(acText, True)
                 Dim sngTextWidth As Double = 0.0
                 sngTextWidth = Math.Abs(acText.Bounds.Value.MaxPoint.X - acText.Bounds.Value.MinPoint.X)
             End Using
             trx.Commit()
         End Using
-        Return PL
+        Return textObject
     End Function
 
     ''' <summary>
@@ -999,8 +997,7 @@ Public Module ZALVITRO_Acad_Utilities
         If PtRes.Status = PromptStatus.Cancel Then
             Return Nothing
         ElseIf PtRes.Status = PromptStatus.OK Then
-            Dim newpt As New Point3d
-            newpt = PtRes.Value
+            Dim newpt As Point3d = PtRes.Value
             snglPt.x = newpt.X
             snglPt.y = newpt.Y
             snglPt.z = newpt.Z
@@ -1315,7 +1312,7 @@ Public Module ZALVITRO_Acad_Utilities
 
         Dim curDoc As Document = Application.DocumentManager.MdiActiveDocument
 
-        Dim acRb As ResultBuffer = New ResultBuffer
+        Dim acRb As ResultBuffer
         Dim xdatastr As New List(Of String)
 
         Using DocLock As DocumentLock = curDoc.LockDocument
@@ -1586,7 +1583,7 @@ Public Module ZALVITRO_Acad_Utilities
         ' The "<By Layer>" placeholder is checked once, before the loop. Each object then gets its
         ' own layer name in the second item. Because the array is shared with the caller, xdata(1)
         ' still holds the last object's layer name afterwards.
-        Dim bBypLayer As Boolean = xdata(1) = "<By Layer>"
+        Dim bByLayer As Boolean = xdata(1) = "<By Layer>"
 
         Try
             Dim db As Database
@@ -1615,14 +1612,14 @@ Public Module ZALVITRO_Acad_Utilities
                     For Each oid As ObjectId In all_oids
                         Dim Ent As Entity = DirectCast(trx.GetObject(oid, OpenMode.ForWrite), Entity)
 
-                        If bBypLayer = True Then
+                        If bByLayer = True Then
                             xdata(1) = Ent.Layer
                         End If
                         ' An empty third value writes only the 1001 application-name item. This
                         ' replaces any earlier data this object had under that application.
                         If xdata(2) = "" Then
                             Dim resBuf1 =
-                                New ResultBuffer(New TypedValue(1001, xdata(0)))
+                                New ResultBuffer(New TypedValue(DxfCode.ExtendedDataRegAppName, xdata(0)))
 
                             Ent.XData = resBuf1
                         Else

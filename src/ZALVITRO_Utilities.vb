@@ -1,7 +1,6 @@
 Public Class ZALVITRO_Utilities
     Public Shared Function GetServerName(ByVal constr As String) As String
-        Dim test As String = constr
-        For Each item As String In test.Split(";")
+        For Each item As String In constr.Split(";")
             ' Matching ignores case, the returned name is upper-cased, and the first match wins.
             If item.ToUpper.Contains("SERVER=") Then Return item.ToUpper.Replace("SERVER=", "")
         Next
@@ -9,8 +8,7 @@ Public Class ZALVITRO_Utilities
         Return ""
     End Function
     Public Shared Function GetDataBaseName(ByVal constr As String) As String
-        Dim test As String = constr
-        For Each item As String In test.Split(";")
+        For Each item As String In constr.Split(";")
             If item.ToUpper.Contains("DATABASE=") Then Return item.ToUpper.Replace("DATABASE=", "")
         Next
         Return ""
