@@ -1402,10 +1402,10 @@ Public Module ZALVITRO_Acad_Utilities
         Catch ex As Autodesk.AutoCAD.Runtime.Exception
             ' Check if the file could not be found
 
-            If ex.ErrorStatus = CType(53, ErrorStatus) Then
+            If ex.ErrorStatus = ErrorStatus.FilerError Then
                 ed.WriteMessage(vbLf & "Could not find file ""{0}"".",
                                 Filename)
-            ElseIf ex.ErrorStatus = CType(95, ErrorStatus) Then
+            ElseIf ex.ErrorStatus = ErrorStatus.DuplicateRecordName Then
                 ' Check if the linetypes were already defined
                 ed.WriteMessage(vbLf & "Cannot load already defined linetypes.")
             Else

@@ -501,7 +501,7 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
 
         ''' <summary>Loads the linetypes named (or "*" for all) from a .lin file; none is loaded when one is already defined.</summary>
         Public Sub LoadLineTypeFile(ltypeName As String, filename As String)
-            If Not File.Exists(filename) Then Throw New AcException(ErrorStatus.FileNotFound)
+            If Not File.Exists(filename) Then Throw New AcException(ErrorStatus.FilerError)
             Dim found As New List(Of LinetypeTableRecord)
             For Each line In File.ReadAllLines(filename)
                 If line.StartsWith("*") Then
@@ -521,7 +521,7 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
 
         ''' <summary>Reads a drawing in the stand-in's own text format: one "Key value" line per setting.</summary>
         Public Sub ReadDwgFile(fileName As String, mode As FileOpenMode, allowCPConversion As Boolean, password As String)
-            If Not File.Exists(fileName) Then Throw New AcException(ErrorStatus.FileNotFound)
+            If Not File.Exists(fileName) Then Throw New AcException(ErrorStatus.FilerError)
             If Table(LayerTableId).Records.Count = 0 Then BuildDefaults()
             For Each line In File.ReadAllLines(fileName)
                 If line.StartsWith("Insbase ") Then
@@ -564,7 +564,7 @@ Namespace Global.Autodesk.AutoCAD.DatabaseServices
                 Dim beside = Path.Combine(Path.GetDirectoryName(database.FileName), fileName)
                 If File.Exists(beside) Then Return beside
             End If
-            Throw New AcException(ErrorStatus.FileNotFound)
+            Throw New AcException(ErrorStatus.FilerError)
         End Function
     End Class
 

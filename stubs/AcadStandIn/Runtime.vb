@@ -13,7 +13,7 @@ Namespace Global.Autodesk.AutoCAD.Runtime
         NullObjectId = 7
         RegappIdNotFound = 8
         BadLayerName = 9
-        FileNotFound = 53
+        FilerError = 53
         DuplicateRecordName = 95
     End Enum
 
