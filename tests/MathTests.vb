@@ -5,7 +5,7 @@ Imports Xunit
 ''' <summary>The geometry helpers and the data helpers, from the examples in their comments.</summary>
 Public Class MathTests
 
-    ' J14
+    ' Geometry
     <Fact>
     Public Sub CmathDistancesAnglesAndDeltas()
         Assert.Equal(5.0, ZALVITRO_Cmath.Dis2D(0, 0, 3, 4))
@@ -38,7 +38,7 @@ Public Class MathTests
         Assert.Equal(New Point3d(1, 4, 3), ShiftYAtPoint(p, 2))
     End Sub
 
-    ' J15
+    ' Data helpers
     <Fact>
     Public Sub ConnectionStringNamesAreUpperCased()
         Assert.Equal("ABC", ZALVITRO_Utilities.GetServerName("Server=abc;Database=Main"))

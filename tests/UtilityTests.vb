@@ -28,7 +28,7 @@ Public Class UtilityTests
         Return New ZALVITRO_TextStyle With {.Name = name, .Font = font, .Height = "0.1", .Width = "1", .Angle = "0", .Color = "7", .Layer = "TXT"}
     End Function
 
-    ' J6
+    ' Layers
     <Fact>
     Public Sub LayersAreCreatedFoundAndListed()
         NewDrawing()
@@ -138,7 +138,7 @@ Public Class UtilityTests
         End Using
     End Sub
 
-    ' J7
+    ' Text styles
     <Fact>
     Public Sub TextStylesAreCreatedFromZalvitroStyles()
         NewDrawing()
@@ -171,7 +171,7 @@ Public Class UtilityTests
         Assert.Equal(AcColor.acWhite, lyr.TrueColor.ColorIndex)
     End Sub
 
-    ' J8
+    ' Drawing
     <Fact>
     Public Sub LinesAndPolylinesAreDrawn()
         NewDrawing()
@@ -230,7 +230,7 @@ Public Class UtilityTests
         Assert.Equal(4 * 4.8, measured.Bounds.Value.MaxPoint.X - measured.Bounds.Value.MinPoint.X, 6)
     End Sub
 
-    ' J9
+    ' XData
     <Fact>
     Public Sub XdataIsWrittenReadAndErasedByApplication()
         NewDrawing()
@@ -284,7 +284,7 @@ Public Class UtilityTests
         Assert.Equal(2, Entities().Count)
     End Sub
 
-    ' J10
+    ' Picks
     <Fact>
     Public Sub PicksReadTheTypedInput()
         NewDrawing()
@@ -316,7 +316,7 @@ Public Class UtilityTests
         Assert.Null(GetObjectbyID(line.ObjectId))
     End Sub
 
-    ' J11
+    ' Paper space and view
     <Fact>
     Public Sub ViewportMapsModelPointsToPaperAndZoomSetsTheView()
         NewDrawing()
@@ -331,7 +331,7 @@ Public Class UtilityTests
         Assert.Equal({100.0, 50, 50, 25}, {view.Width, view.Height, view.CenterPoint.X, view.CenterPoint.Y})
     End Sub
 
-    ' J12
+    ' Linetypes
     <Fact>
     Public Sub LinetypesLoadOnceFromALinFile()
         NewDrawing()
@@ -353,7 +353,7 @@ Public Class UtilityTests
         File.Delete(lin)
     End Sub
 
-    ' J13
+    ' Drawing files
     Private Shared Function OpenDrawing(name As String, Optional readOnlyFile As Boolean = False) As Document
         Dim file = IO.Path.Combine(IO.Path.GetTempPath(), name & Guid.NewGuid().ToString("N") & ".dwg")
         IO.File.WriteAllText(file, "Insbase 1,2,3" & vbLf)
