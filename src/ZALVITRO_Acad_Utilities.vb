@@ -969,8 +969,8 @@ Public Module ZALVITRO_Acad_Utilities
                 acText.TextString = strText
                 textObject = blkTblRec.AppendEntity(acText).GetObject(OpenMode.ForRead)
                 trx.AddNewlyCreatedDBObject(acText, True)
-                Dim sngTextWidth As Double = 0.0
-                sngTextWidth = Math.Abs(acText.Bounds.Value.MaxPoint.X - acText.Bounds.Value.MinPoint.X)
+                Dim textWidth As Double = 0.0
+                textWidth = Math.Abs(acText.Bounds.Value.MaxPoint.X - acText.Bounds.Value.MinPoint.X)
             End Using
             trx.Commit()
         End Using

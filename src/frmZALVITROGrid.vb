@@ -136,7 +136,7 @@ Public Class frmZALVITROGrid
             If acPntVar2 Is Nothing Then Exit Sub
             Dim xSP As Double = CDbl(tbXSpacing.Text)
             Dim ySP As Double = CDbl(tbYSpacing.Text)
-            Dim ht2 As Double = CDbl(tbHeight.Text)
+            Dim textHeight As Double = CDbl(tbHeight.Text)
             strTextLayer = tbTextLayer.Text
             strLayer = tbGridLayer.Text
             If ZALVITRO_Acad_Utilities.DoesLayerExist(strTextLayer) = False Then
@@ -218,19 +218,19 @@ Public Class frmZALVITROGrid
             If cbLeft.Checked = True Then
                 ' The label sits a quarter of the text height away from the line end, at 45
                 ' degrees. For example, height 0.08 gives an offset of 0.02.
-                Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acHori1, Math.PI / 4, ht2 * 0.25)
+                Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acHori1, Math.PI / 4, textHeight * 0.25)
                 ' For example, prefix "N " with Y 1300 and two places gives "N 1300.00".
                 strText = tbNorth.Text & Format(acHori1.Y, strFormat)
-                acBSText = ZALVITRO_Acad_Utilities.DrawText2(TextPosition, strText, True, ht2, strTextLayer, strTextStyle, strFont, acRBGrid, 0.0, Nothing)
+                acBSText = ZALVITRO_Acad_Utilities.DrawText2(TextPosition, strText, True, textHeight, strTextLayer, strTextStyle, strFont, acRBGrid, 0.0, Nothing)
                 ' Track for rollback
                 If acBSText IsNot Nothing Then createdEntityIds.Add(acBSText.ObjectId)
             End If
             If cbRight.Checked = True Then
-                Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acHori2, (3 * Math.PI) / 4, ht2 * 0.25)
+                Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acHori2, (3 * Math.PI) / 4, textHeight * 0.25)
                 ' acHori1.Y is used for the right label too; both line ends share the same Y
                 ' because they moved by the same offsets.
                 strText = tbNorth.Text & Format(acHori1.Y, strFormat)
-                acBSText = ZALVITRO_Acad_Utilities.DrawTextRT(TextPosition, strText, True, ht2, strTextLayer, strTextStyle, strFont, acRBGrid, 0.0, Nothing)
+                acBSText = ZALVITRO_Acad_Utilities.DrawTextRT(TextPosition, strText, True, textHeight, strTextLayer, strTextStyle, strFont, acRBGrid, 0.0, Nothing)
                 ' Track for rollback
                 If acBSText IsNot Nothing Then createdEntityIds.Add(acBSText.ObjectId)
             End If
@@ -257,16 +257,16 @@ Public Class frmZALVITROGrid
                 acBSLine = Nothing
 
                 If cbLeft.Checked = True Then
-                    Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acHori1, Math.PI / 4, ht2 * 0.25)
+                    Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acHori1, Math.PI / 4, textHeight * 0.25)
                     strText = tbNorth.Text & Format(acHori1.Y, strFormat)
-                    acBSText = ZALVITRO_Acad_Utilities.DrawText2(TextPosition, strText, True, ht2, strTextLayer, strTextStyle, strFont, acRBGrid, 0.0, Nothing)
+                    acBSText = ZALVITRO_Acad_Utilities.DrawText2(TextPosition, strText, True, textHeight, strTextLayer, strTextStyle, strFont, acRBGrid, 0.0, Nothing)
                     ' Track for rollback
                     If acBSText IsNot Nothing Then createdEntityIds.Add(acBSText.ObjectId)
                 End If
                 If cbRight.Checked = True Then
-                    Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acHori2, (3 * Math.PI) / 4, ht2 * 0.25)
+                    Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acHori2, (3 * Math.PI) / 4, textHeight * 0.25)
                     strText = tbNorth.Text & Format(acHori1.Y, strFormat)
-                    acBSText = ZALVITRO_Acad_Utilities.DrawTextRT(TextPosition, strText, True, ht2, strTextLayer, strTextStyle, strFont, acRBGrid, 0.0, Nothing)
+                    acBSText = ZALVITRO_Acad_Utilities.DrawTextRT(TextPosition, strText, True, textHeight, strTextLayer, strTextStyle, strFont, acRBGrid, 0.0, Nothing)
                     ' Track for rollback
                     If acBSText IsNot Nothing Then createdEntityIds.Add(acBSText.ObjectId)
                 End If
@@ -291,17 +291,17 @@ Public Class frmZALVITROGrid
                 If cbTop.Checked = True Then
                     ' The top label is moved down-right from the line's upper end and rotated -90
                     ' degrees to run along the vertical line.
-                    Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acVert2, -Math.PI / 4, ht2 * 0.25)
+                    Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acVert2, -Math.PI / 4, textHeight * 0.25)
                     strText = tbEast.Text & Format(acVert2.X, strFormat)
-                    acBSText = ZALVITRO_Acad_Utilities.DrawText2(TextPosition, strText, True, ht2, strTextLayer, strTextStyle, strFont, acRBGrid, -Math.PI / 2, Nothing)
+                    acBSText = ZALVITRO_Acad_Utilities.DrawText2(TextPosition, strText, True, textHeight, strTextLayer, strTextStyle, strFont, acRBGrid, -Math.PI / 2, Nothing)
                     ' Track for rollback
                     If acBSText IsNot Nothing Then createdEntityIds.Add(acBSText.ObjectId)
                 End If
 
                 If cbBottom.Checked = True Then
-                    Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acVert1, Math.PI / 4, ht2 * 0.25)
+                    Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acVert1, Math.PI / 4, textHeight * 0.25)
                     strText = tbEast.Text & Format(acVert1.X, strFormat)
-                    acBSText = ZALVITRO_Acad_Utilities.DrawTextRT(TextPosition, strText, True, ht2, strTextLayer, strTextStyle, strFont, acRBGrid, -Math.PI / 2, Nothing)
+                    acBSText = ZALVITRO_Acad_Utilities.DrawTextRT(TextPosition, strText, True, textHeight, strTextLayer, strTextStyle, strFont, acRBGrid, -Math.PI / 2, Nothing)
                     ' Track for rollback
                     If acBSText IsNot Nothing Then createdEntityIds.Add(acBSText.ObjectId)
                 End If
@@ -327,16 +327,16 @@ Public Class frmZALVITROGrid
 
                     ' Draw text
                     If cbTop.Checked = True Then
-                        Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acVert2, -Math.PI / 4, ht2 * 0.25)
+                        Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acVert2, -Math.PI / 4, textHeight * 0.25)
                         strText = tbEast.Text & Format(acVert2.X, strFormat)
-                        acBSText = ZALVITRO_Acad_Utilities.DrawText2(TextPosition, strText, True, ht2, strTextLayer, strTextStyle, strFont, acRBGrid, -Math.PI / 2, Nothing)
+                        acBSText = ZALVITRO_Acad_Utilities.DrawText2(TextPosition, strText, True, textHeight, strTextLayer, strTextStyle, strFont, acRBGrid, -Math.PI / 2, Nothing)
                         ' Track for rollback
                         If acBSText IsNot Nothing Then createdEntityIds.Add(acBSText.ObjectId)
                     End If
                     If cbBottom.Checked = True Then
-                        Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acVert1, Math.PI / 4, ht2 * 0.25)
+                        Dim TextPosition As Point3d = ZALVITRO_Acad_Utilities.PolarPoint(acVert1, Math.PI / 4, textHeight * 0.25)
                         strText = tbEast.Text & Format(acVert1.X, strFormat)
-                        acBSText = ZALVITRO_Acad_Utilities.DrawTextRT(TextPosition, strText, True, ht2, strTextLayer, strTextStyle, strFont, acRBGrid, -Math.PI / 2, Nothing)
+                        acBSText = ZALVITRO_Acad_Utilities.DrawTextRT(TextPosition, strText, True, textHeight, strTextLayer, strTextStyle, strFont, acRBGrid, -Math.PI / 2, Nothing)
                         ' Track for rollback
                         If acBSText IsNot Nothing Then createdEntityIds.Add(acBSText.ObjectId)
                     End If
